@@ -135,11 +135,11 @@ Public Class Signal
 	' Stop recording and copy obtained data to the object.
 	Public Sub RecordDone()
 		If Not RecordInit Then Return
+		RecordBuff.GetCurrentPosition(CapturePos, RecordPos)
 		If Recording() Then
 			'If we have read all available valid data from the capture buffer and 
 			'there is no Timer Interrupt active to put additional data into the buffers, 
 			'the only way to read more is to Stop the capture and then do another Start.
-			RecordBuff.GetCurrentPosition(CapturePos, RecordPos)
 			RecordBuff.Stop()
 			While Recording()
 				Sleep(100)
@@ -218,7 +218,7 @@ Public Class Signal
 	Private Declare Function mmioCreateChunk Lib "winmm.dll" (ByVal hmmio As IntPtr, ByRef lpck As MMCKINFO, ByVal uFlags As Integer) As Integer
 	Private Declare Function mmioOpen Lib "winmm.dll" Alias "mmioOpenA" (ByVal szFileName As String, ByVal JunkRef As Integer, ByVal dwOpenFlags As Integer) As IntPtr
 	Private Declare Function mmioRead Lib "winmm.dll" (ByVal hmmio As IntPtr, ByVal pch As IntPtr, ByVal cch As Integer) As Integer
-	Private Declare Function mmioWrite Lib "winmm.dll" (ByVal hmmio As IntPtr, ByVal pch As Integer, ByVal cch As Integer) As Integer
+	Private Declare Function mmioWrite Lib "winmm.dll" (ByVal hmmio As IntPtr, ByVal pch As IntPtr, ByVal cch As Integer) As Integer
 	Private Declare Function mmioSeek Lib "winmm.dll" (ByVal hmmio As IntPtr, ByVal lOffset As Integer, ByVal iOrigin As Integer) As Integer
 	Private Declare Function mmioStringToFOURCC Lib "winmm.dll" Alias "mmioStringToFOURCCA" (ByVal sz As String, ByVal uFlags As Integer) As Integer
 	Private Declare Function mmioAscend Lib "winmm.dll" (ByVal hmmio As IntPtr, ByRef lpck As MMCKINFO, ByVal uFlags As Integer) As Integer
@@ -317,10 +317,10 @@ Public Class Signal
 		Dim subc(0 To 4096) As Byte
 		Dim subs(0 To 2048) As Short
 
-		i = 1
-		While i <= dwNumSamples
+		i = 0
+		While i < dwNumSamples
 			'// get the amount to read in this iteration
-			dwDataNeeded = (dwNumSamples - i + 1) * dwNumChannels * bytesperchannel
+			dwDataNeeded = (dwNumSamples - i) * dwNumChannels * bytesperchannel
 			If dwDataNeeded > 4096 Then dwDataNeeded = 4096
 
 			If bytesperchannel = 1 Then
@@ -463,10 +463,10 @@ Public Class Signal
 		Dim subc(0 To 4096) As Byte
 		Dim subs(0 To 2048) As Short
 
-		i = 1
-		While i <= dwNumSamples
+		i = 0
+		While i < dwNumSamples
 			'// get the amount to read in this iteration
-			dwDataNeeded = (dwNumSamples - i + 1) * dwNumChannels * bytesperchannel
+			dwDataNeeded = (dwNumSamples - i) * dwNumChannels * bytesperchannel
 			If dwDataNeeded > 4096 Then dwDataNeeded = 4096
 
 			If bytesperchannel = 1 Then

@@ -109,14 +109,14 @@ Public Class WaveShort
 
   'Default property uses 1 as lowest point of array,
   'values beyond the end of the current array are ignored
-  Public Default Property Item(ByVal index As Integer) As Short
+  Public Default Property Element(ByVal index As Integer) As Short
     Get
       ' Reads outside the wave return 0, and writes outside it are dropped.
       index = index - _lobound
       If 0 <= index And index < _siz Then
-        Item = _buf(index)
+        Element = _buf(index)
       Else
-        Item = 0
+        Element = 0
       End If
     End Get
     Set(ByVal Value As Short)

@@ -53,7 +53,7 @@ Public Class WaveComplex
 
 #Region "Array-like operations"
 
-	Public Default Property Item(ByVal index As Integer) As Complex
+	Public Default Property Element(ByVal index As Integer) As Complex
 		Get
 			index -= _lobound
 			If 0 <= index And index < _siz Then

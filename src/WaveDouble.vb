@@ -51,7 +51,7 @@ Public Class WaveDouble
 #Region "Array-like operations"
 
 	' Return element with given index
-	Public Default Property Item(ByVal index As Integer) As Double
+	Public Default Property Element(ByVal index As Integer) As Double
 		Get
 			index -= _lobound
 			If 0 <= index And index < _siz Then
