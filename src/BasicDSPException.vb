@@ -6,6 +6,6 @@ Public Class BasicDSPException : Inherits Exception
         MyBase.New(Message)
     End Sub
     Public Overrides Function ToString() As String
-        Return "BsicDSPException: " & Me.Message & " " & Me.StackTrace
+        Return "BasicDSPException: " & Me.Message & " " & Me.StackTrace
     End Function
 End Class
