@@ -104,7 +104,7 @@ Public Class CaptureBuffer
         If _stopped Then Return _stoppedAt
         Dim align As Integer = Math.Max(1, CInt(_desc.Format.BlockAlign))
         Dim n As Long = CLng(_clock.Elapsed.TotalSeconds * _desc.Format.AverageBytesPerSecond)
-        Return CInt(Math.Min(n, _desc.BufferBytes)) \ align * align
+        Return (CInt(Math.Min(n, _desc.BufferBytes)) \ align) * align
     End Function
 
     Public ReadOnly Property Capturing() As Boolean
