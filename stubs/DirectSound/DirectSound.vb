@@ -89,7 +89,7 @@ Public Class CaptureBuffer
 
     Public Sub Start(ByVal looping As Boolean)
         Dim path As String = Environment.GetEnvironmentVariable("DIRECTSOUND_CAPTURE")
-        If Not String.IsNullOrEmpty(path) Then _source = File.ReadAllBytes(path)
+        _source = If(String.IsNullOrEmpty(path), New Byte() {}, File.ReadAllBytes(path))
         _stopped = False
         _clock.Restart()
     End Sub
