@@ -22,9 +22,10 @@ Module Example
         sig.SaveWaveFile(fname)
         sig = New Signal(fname)
 
-        Dim spect As Spectrum = DFT.ComplexFFT(sig.Float().Complex()).Half()
+        Dim samples As Waveform = sig.Float()
+        Dim spect As Spectrum = DFT.ComplexFFT(samples.Complex()).Half()
         Dim lowpass As LTISystem = Filter.NRLowPass(1000 / sig.Rate, 51)
-        Dim filtered As Waveform = lowpass.Filter(sig.Float())
+        Dim filtered As Waveform = lowpass.Filter(samples)
 
         Dim form As New Form With {.Text = "BasicDSP example", .Size = New Drawing.Size(900, 700)}
         Dim zgc As New ZedGraph.ZedGraphControl With {.Dock = DockStyle.Fill}

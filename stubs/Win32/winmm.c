@@ -3,7 +3,6 @@
  * libwinmm.so, which Mono loads for "winmm.dll". */
 #include <stdio.h>
 #include <stdint.h>
-#include <string.h>
 
 typedef struct {
     uint32_t ckid, cksize, fccType, dwDataOffset, dwFlags;
