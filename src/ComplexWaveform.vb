@@ -10,6 +10,7 @@ Public Class ComplexWaveform
 
         ' A bad start falls back to 0 and the length is clipped to what remains, so len <= 0 gives
         ' an empty segment.
+        first -= _lobound
         If (first < 0) Or (first >= _siz) Then first = 0  ' Check range.
         If (len < 0) Then len = 0
         If (first + len > _siz) Then len = _siz - first

@@ -129,7 +129,7 @@ Public Class Filter
         resfilt.b(1) = -2 * r * Math.Cos(w0)
         resfilt.b(2) = r * r
         ' Must follow the b assignments so the normalisation reads the finished filter.
-        resfilt.a(0) = resfilt.a(0) / resfilt.Response(0).Mag   ' Normalize the filter.
+        resfilt.a(0) = resfilt.a(0) / resfilt.Response(freq).Mag   ' Normalize the filter to unit gain at freq.
         Return (resfilt)
     End Function
     Public Shared Function ButterworthPoles(ByVal freq As Double, ByVal nsection As Integer) As Complex()

@@ -75,7 +75,7 @@ Public Class LTISystem
     Function Response(ByVal freq As Double) As Complex
         Dim rot(s.Length) As Complex
         Dim cnum, cden As Complex
-        Dim exp As Complex = Complex.Exp(New Complex(0, 2 * Math.PI * freq))
+        Dim exp As Complex = Complex.Exp(New Complex(0, -2 * Math.PI * freq))
         rot(0) = New Complex(1) : rot(1) = exp
         For i As Integer = 2 To s.Length - 1
             rot(i) = rot(i - 1) * exp

@@ -71,8 +71,8 @@ Public Class LTISystemChain
 
     ReadOnly Property Response(ByVal freq As Double) As Complex
         Get
-            ' An empty chain returns response 0.
-            If _nsection = 0 Then Return New Complex(0, 0)
+            ' An empty chain passes its input unchanged: response 1.
+            If _nsection = 0 Then Return New Complex(1, 0)
 
             Dim tot As Complex = _section(0).Response(freq)
 

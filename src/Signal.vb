@@ -35,6 +35,7 @@ Public Class Signal
 
 	' Return a part of the array.
 	Public Function Cut(ByVal first As Integer, ByVal len As Integer) As Signal
+		first -= _lobound
 		If first < 0 Or first >= _siz Then first = 0
 		If len < 0 Then len = 0
 		If (first + len) > _siz Then len = _siz - first
@@ -90,6 +91,8 @@ Public Class Signal
 		playbuff.Write(0, tmpbuf, LockFlag.EntireBuffer)
 		playbuff.Play(0, BufferPlayFlags.Default)
 		Sleep(1000 * Count / Rate)
+		playbuff.Dispose()
+		dsDevice.Dispose()
 	End Sub
 
 	' Start record "maxsample" integer values with Rate-Frequency
@@ -150,7 +153,7 @@ Public Class Signal
 		_siz = _alloc
 
 		Dim arr As Integer()
-		ReDim arr(2)
+		ReDim arr(0)
 		arr(0) = _alloc
 
 		Array.Copy(RecordBuff.Read(0, GetType(Short), LockFlag.None, arr), _buf, _alloc)
@@ -330,12 +333,12 @@ Public Class Signal
 				If dwDataNeeded <= 0 Then Exit While
 				If dwNumChannels = 1 Then
 					For j = 0 To dwDataNeeded - 1
-						_buf(i) = subc(j)
+						_buf(i) = (subc(j) - 128) * 256
 						i = i + 1
 					Next j
 				Else
 					For j = 0 To dwDataNeeded \ 2 - 1
-						_buf(i) = subc(2 * j)
+						_buf(i) = (subc(2 * j) - 128) * 256
 						i = i + 1
 					Next j
 				End If
@@ -476,12 +479,12 @@ Public Class Signal
 				If dwDataNeeded <= 0 Then Exit While
 				If dwNumChannels = 1 Then
 					For j = 0 To dwDataNeeded - 1
-						_buf(i) = subc(j)
+						_buf(i) = (subc(j) - 128) * 256
 						i = i + 1
 					Next j
 				Else
 					For j = 0 To dwDataNeeded \ 2 - 1
-						_buf(i) = subc(2 * j)
+						_buf(i) = (subc(2 * j) - 128) * 256
 						i = i + 1
 					Next j
 				End If

@@ -12,6 +12,7 @@ Public Class Waveform
   Public Function Cut(ByVal first As Integer, _
                       ByVal len As Integer) As Waveform
     'Clip off some bits
+    first = first - _lobound
     If first < 0 Or first >= _siz Then first = 0
     If len < 0 Then len = 0
     ' A length that runs past the end is cut short, so the copy never reads beyond _siz.
@@ -67,7 +68,7 @@ Public Class WaveShort
   Inherits Wave
   'Just like WaveDouble but 16-bit, instead of double.  It'll do for buffers.
   'The values of the samples are not normalised, but have the same value as 
-  'those in the Wave file
+  'those in a 16-bit Wave file (8-bit samples are centred and scaled to 16 bits)
   Protected _buf() As Short
   'constructors
   Public Sub New(ByVal length As Integer, ByVal rate As Double)

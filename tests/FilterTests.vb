@@ -36,10 +36,9 @@ Public Class FilterTests
     End Sub
 
     <Fact>
-    Public Sub ResonatorPeaksAtItsFrequencyWithUnitGainAtZero()
+    Public Sub ResonatorPeaksAtItsFrequencyWithUnitGainThere()
         Dim r As LTISystem = Filter.Resonator(0.1, 0.01)
-        Assert.Equal(1, r.Response(0).Mag, 9)
-        Assert.InRange(r.Response(0.1).Mag, 10, 10.5)
+        Assert.Equal(1, r.Response(0.1).Mag, 9)
         Assert.True(r.Response(0.1).Mag > 2 * r.Response(0.09).Mag)
         Assert.True(r.Response(0.1).Mag > 2 * r.Response(0.11).Mag)
     End Sub
@@ -77,6 +76,7 @@ Public Class FilterTests
         Assert.Equal(100, y.Rate)
         Assert.Equal(2, sys.Response(0).Mag, 12)
         Assert.Equal(2 / 3, sys.Response(0.5).Mag, 12)
+        Assert.Equal(-0.4, sys.Response(0.25).Imag, 12)
         Dim s As New Signal(3, 8000)
         s(1) = 1000 : s(3) = -100
         Dim o As Signal = sys.Filter(s)
@@ -109,6 +109,6 @@ Public Class FilterTests
         Dim s As New Signal(2, 100)
         s(1) = 2
         Assert.Equal(3S, chain.Filter(s)(2))
-        Assert.Equal(0, New LTISystemChain(0).Response(0.1).Mag)
+        Assert.Equal(1, New LTISystemChain(0).Response(0.1).Mag)
     End Sub
 End Class

@@ -58,8 +58,8 @@ Public Class SignalTests
         Assert.True(s.LoadWaveFile(f))
         Assert.Equal(3, s.Count)
         Assert.Equal(4000, s.Rate)
-        Assert.Equal(128S, s(2))
-        Assert.Equal(255S, s(3))
+        Assert.Equal(0S, s(2))
+        Assert.Equal(32512S, s(3))
         File.Delete(f)
     End Sub
 

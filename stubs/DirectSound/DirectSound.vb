@@ -38,6 +38,9 @@ End Structure
 Public Class Device
     Public Sub SetCooperativeLevel(ByVal owner As IntPtr, ByVal level As CooperativeLevel)
     End Sub
+
+    Public Sub Dispose()
+    End Sub
 End Class
 
 Public Class BufferDescription
@@ -65,6 +68,10 @@ Public Class SecondaryBuffer
     Public Sub Play(ByVal priority As Integer, ByVal flags As BufferPlayFlags)
         Dim path As String = Environment.GetEnvironmentVariable("DIRECTSOUND_PLAYBACK")
         If Not String.IsNullOrEmpty(path) Then File.WriteAllBytes(path, _bytes)
+    End Sub
+
+    Public Sub Dispose()
+        _bytes = Nothing
     End Sub
 End Class
 
