@@ -98,10 +98,15 @@ Public Class Signal
 	' Start record "maxsample" integer values with Rate-Frequency
 	Dim RecordInit As Boolean = False
 	Dim RecordBuff As CaptureBuffer
+	Dim Recorder As Capture
 	Dim RecordPos, CapturePos As Integer
 	Public Sub RecordStart(ByVal maxsample As Integer)
+		If RecordInit Then
+			RecordBuff.Dispose()
+			Recorder.Dispose()
+		End If
 		Dim desc As CaptureBufferDescription = New CaptureBufferDescription
-		Dim recorder As Capture = New Capture
+		Recorder = New Capture
 		Dim wf As WaveFormat
 		wf.FormatTag = WaveFormatTag.Pcm
 		wf.Channels = 1
@@ -157,6 +162,8 @@ Public Class Signal
 		arr(0) = _alloc
 
 		Array.Copy(RecordBuff.Read(0, GetType(Short), LockFlag.None, arr), _buf, _alloc)
+		RecordBuff.Dispose()
+		Recorder.Dispose()
 		RecordInit = False
 	End Sub
 

@@ -76,6 +76,8 @@ Public Class SecondaryBuffer
 End Class
 
 Public Class Capture
+    Public Sub Dispose()
+    End Sub
 End Class
 
 Public Class CaptureBufferDescription
@@ -132,4 +134,8 @@ Public Class CaptureBuffer
         If count > 0 Then Buffer.BlockCopy(_source, offset, result, 0, count)
         Return result
     End Function
+
+    Public Sub Dispose()
+        _source = Nothing
+    End Sub
 End Class
