@@ -16,17 +16,13 @@ Public Class Signal
 	' Read signal from .WAV file
 	Public Sub New(ByVal fname As String)
 		MyBase.New(0, 1, 1)
-		If True Then
-			LoadWaveFile(fname)
-		End If
+		LoadWaveFile(fname)
 	End Sub
 
 	'Read signal from .WAV file
 	Public Sub New(ByVal fname As String, ByVal stime As Double, ByVal duration As Double)
 		MyBase.New(0, 1, 1)
-		If True Then
-			LoadWaveFile(fname, stime, duration)
-		End If
+		LoadWaveFile(fname, stime, duration)
 	End Sub
 
 #End Region
