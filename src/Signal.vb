@@ -237,13 +237,11 @@ Public Class Signal
 		Dim dwNumSamples As Integer
 		Dim dwNumChannels As Integer
 		Dim dwDataNeeded As Integer
-		Dim dwAlignedSize As Integer
 		Dim lpFormat As WAVEFORMATEX
 		Dim sInfoChunk(0 To 49) As Byte
 
 		Dim sound As IntPtr = IntPtr.Zero
 		Dim gchPinned As System.Runtime.InteropServices.GCHandle
-		Dim sAllocated As IntPtr = IntPtr.Zero
 
 		'// open the wave file
 		sound = mmioOpen(sSoundFile, 0, MMIO_READ)
@@ -374,13 +372,11 @@ Public Class Signal
 		Dim dwNumSamples As Integer
 		Dim dwNumChannels As Integer
 		Dim dwDataNeeded As Integer
-		Dim dwAlignedSize As Integer
 		Dim lpFormat As WAVEFORMATEX
 		Dim sInfoChunk(0 To 49) As Byte
 
 		Dim sound As IntPtr = IntPtr.Zero
 		Dim gchPinned As System.Runtime.InteropServices.GCHandle
-		Dim sAllocated As IntPtr = IntPtr.Zero
 		Dim dwStartPosInBytes As Integer
 
 		'// open the wave file
@@ -519,15 +515,9 @@ Public Class Signal
 		Dim sound As IntPtr = IntPtr.Zero
 		Dim gchPinned As System.Runtime.InteropServices.GCHandle
 		Dim wfm As WAVEFORMATEX
-		Dim numSamples As Integer
 		Dim chunk As MMCKINFO
 		Dim parentck As MMCKINFO
 		Dim ckRIFF As MMCKINFO
-		Dim lbloop As Integer
-		Dim subs(0 To 2048) As Short
-
-		lbloop = 0
-		numSamples = _siz
 
 		' open the wave file
 		sound = mmioOpen(sSoundFile, 0, MMIO_CREATE Or MMIO_WRITE)
