@@ -103,18 +103,12 @@ Public Class Filter
         Return (bpfilt)
     End Function
     Public Shared Function NRHighPass(ByVal freq As Double, ByVal ncoeff As Integer) As LTISystem
-        Dim hpfilt As LTISystem
-
-        hpfilt = NRHighPassTransform(NRLowPass(0.5 - freq, ncoeff))
-        Return (hpfilt)
+        Return NRHighPassTransform(NRLowPass(0.5 - freq, ncoeff))
     End Function
     Public Shared Function NRBandPass(ByVal lofreq As Double, ByVal hifreq As Double, ByVal ncoeff As Integer) As LTISystem
-        Dim bpfilt As LTISystem
-
         ' Example: 0.1 to 0.2 designs a 0.05 low-pass and shifts it to 0.15 by multiplying with
         ' 2cos(i·w0).
-        bpfilt = NRBandPassTransform(NRLowPass((hifreq - lofreq) / 2, ncoeff), (lofreq + hifreq) / 2)
-        Return (bpfilt)
+        Return NRBandPassTransform(NRLowPass((hifreq - lofreq) / 2, ncoeff), (lofreq + hifreq) / 2)
     End Function
     Public Shared Function Resonator(ByVal freq As Double, ByVal bwidth As Double) As LTISystem
         Dim r, w0, dw As Double

@@ -52,11 +52,8 @@ Public Class Signal
 #Region "Play/Rec"
 	' Replay signal
 	Public Sub Replay()
-		Dim p As Process
-		p = System.Diagnostics.Process.GetCurrentProcess
-
 		Dim hWnd As IntPtr
-		hWnd = CType(p.MainWindowHandle.ToInt32, IntPtr)
+		hWnd = System.Diagnostics.Process.GetCurrentProcess.MainWindowHandle
 
 		If hWnd = 0 Then
 			hWnd = CType(GetDesktopWindow, IntPtr)
@@ -153,11 +150,7 @@ Public Class Signal
 		ReDim _buf(0 To _alloc)
 		_siz = _alloc
 
-		Dim arr As Integer()
-		ReDim arr(0)
-		arr(0) = _alloc
-
-		Array.Copy(RecordBuff.Read(0, GetType(Short), LockFlag.None, arr), _buf, _alloc)
+		Array.Copy(RecordBuff.Read(0, GetType(Short), LockFlag.None, New Integer() {_alloc}), _buf, _alloc)
 		RecordBuff.Dispose()
 		Recorder.Dispose()
 		RecordInit = False

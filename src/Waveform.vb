@@ -58,7 +58,7 @@ Public Class Waveform
     'Convert to complex
     Dim ot As New ComplexWaveform(Count, Rate)
     For i As Integer = 1 To Count
-      ot(i) = CType(_buf(i - _lobound), Complex)
+      ot(i) = _buf(i - _lobound)
     Next
     Return ot
   End Function

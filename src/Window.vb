@@ -48,7 +48,7 @@ Public Class Window
 
     k = 2 * Math.PI / (iwv.Count - 1)
     For i = 1 To y.Count
-      y.Element(i) = CType(0.54 - 0.46 * Math.Cos(k * (i - 1)), Complex) * iwv.Element(i)
+      y.Element(i) = (0.54 - 0.46 * Math.Cos(k * (i - 1))) * iwv.Element(i)
     Next i
     Return y
   End Function
