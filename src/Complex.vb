@@ -11,20 +11,14 @@ Public Class Complex
         _im = 0.0
     End Sub
     Public Sub New(ByVal rval As Double)	' default j0.0
-        _re = 0.0
-        _im = 0.0
         _re = rval
         _im = 0.0
     End Sub
     Public Sub New(ByVal rval As Double, ByVal ival As Double)
-        _re = 0
-        _im = 0
         _re = rval
         _im = ival
     End Sub
     Public Sub New(ByVal cval As Complex) ' Constructor.
-        _re = 0.0
-        _im = 0.0
         _re = cval.Real
         _im = cval.Imag
     End Sub
