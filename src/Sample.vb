@@ -24,8 +24,8 @@ Public Class Sample
     Public Shared Function Quantise(ByVal amp As Double, ByVal quanta As Double) As Short
         ' amp 0.5 with quanta 0.001 gives 500.
         Dim v As Integer = CInt(amp / quanta)
-        If v > 32767 Then Return 32767
-        If v < -32768 Then Return -32768
+        If v > Short.MaxValue Then Return Short.MaxValue
+        If v < Short.MinValue Then Return Short.MinValue
         Return CShort(v)
     End Function
 
