@@ -70,7 +70,7 @@ Public Class DFT
         For j = 0 To size - 1
             rn = j
             rev = 0
-            For mysize As Integer = 1 To i
+            For bit As Integer = 1 To i
                 rev *= 2
                 If ((rn And 1) = 1) Then rev = rev Or 1
                 rn \= 2
@@ -95,7 +95,7 @@ Public Class DFT
         Dim w As Complex
         Dim fftsize As Integer
         Dim section As Integer
-        Dim signbit, index As Integer
+        Dim k, index As Integer
         Dim s As Spectrum
         Dim ridx() As Integer
         Dim i As Integer
@@ -114,15 +114,15 @@ Public Class DFT
         ' Each pass merges sub-transforms of length section into ones twice as long, giving
         ' log2(fftsize) passes.
         Do While (section < fftsize)
-            For signbit = 0 To section - 1
+            For k = 0 To section - 1
                 ' Twiddle factor e^(-jπk/section). Example: section=2, k=1 gives -j.
-                w = Complex.Exp(New Complex(0, -Math.PI * signbit / section))
-                index = signbit
+                w = Complex.Exp(New Complex(0, -Math.PI * k / section))
+                index = k
                 Do While (index < fftsize)
                     FFTButterfly(s(index), s(index + section), w)
                     index = index + (2 * section)
                 Loop
-            Next signbit
+            Next k
             section = section * 2
         Loop
         ' Scale the coefficients (convert into Volts).
@@ -139,7 +139,7 @@ Public Class DFT
     Public Shared Function ComplexIFFT(ByRef s As Spectrum) As ComplexWaveform
         Dim w As Complex
         Dim section As Integer
-        Dim signbit, index As Integer
+        Dim k, index As Integer
         Dim ridx() As Integer
         Dim i As Integer
         Dim x As ComplexWaveform
@@ -154,15 +154,15 @@ Public Class DFT
         ' Perform the FFT by dividing an N-point transform into N 1-point transforms.
         section = 1
         Do While (section < s.Count)
-            For signbit = 0 To section - 1
+            For k = 0 To section - 1
                 ' Positive exponent and no 1/N factor, undoing the scaled forward FFT.
-                w = Complex.Exp(New Complex(0, Math.PI * signbit / section))
-                index = signbit + 1
+                w = Complex.Exp(New Complex(0, Math.PI * k / section))
+                index = k + 1
                 Do While (index <= s.Count)
                     FFTButterfly(x(index), x(index + section), w)
                     index = index + (2 * section)
                 Loop
-            Next signbit
+            Next k
             section = section * 2
         Loop
         Return (x)

@@ -59,17 +59,17 @@ Public Class Window
   ''' </summary>
   Private Shared Function besselI0(ByVal p As Double) As Double
     'internal function, evaluates a Bessel function
-    Dim terms, retval, sum, ratio As Double
+    Dim terms, factorial, sum, ratio As Double
     Dim n As Integer
     p /= 2
     terms = 1
     sum = 1
-    retval = 1
+    factorial = 1
     n = 1
     Do
       terms *= p
-      retval *= n
-      ratio = terms / retval
+      factorial *= n
+      ratio = terms / factorial
       sum += ratio * ratio
       n += 1
     Loop While n < ITERLIMIT And ratio > CONVERGE
