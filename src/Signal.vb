@@ -213,7 +213,7 @@ Public Class Signal
 
 	Private Declare Function mmioClose Lib "winmm.dll" (ByVal hmmio As IntPtr, ByVal uFlags As Integer) As Integer
 	Private Declare Function mmioDescend Lib "winmm.dll" Alias "mmioDescend" (ByVal hmmio As IntPtr, ByRef lpck As MMCKINFO, ByRef lpckParent As MMCKINFO, ByVal uFlags As Integer) As Integer
-	Private Declare Function mmioDescendParent Lib "winmm.dll" Alias "mmioDescend" (ByVal hmmio As IntPtr, ByRef lpck As MMCKINFO, ByVal x As Integer, ByVal uFlags As Integer) As Integer
+	Private Declare Function mmioDescendParent Lib "winmm.dll" Alias "mmioDescend" (ByVal hmmio As IntPtr, ByRef lpck As MMCKINFO, ByVal lpckParent As Integer, ByVal uFlags As Integer) As Integer
 	Private Declare Function mmioCreateChunk Lib "winmm.dll" (ByVal hmmio As IntPtr, ByRef lpck As MMCKINFO, ByVal uFlags As Integer) As Integer
 	Private Declare Function mmioOpen Lib "winmm.dll" Alias "mmioOpenA" (ByVal szFileName As String, ByVal JunkRef As Integer, ByVal dwOpenFlags As Integer) As IntPtr
 	Private Declare Function mmioRead Lib "winmm.dll" (ByVal hmmio As IntPtr, ByVal pch As IntPtr, ByVal cch As Integer) As Integer
@@ -242,7 +242,7 @@ Public Class Signal
 
 		Dim i, j As Integer
 
-		Dim parentck As New MMCKINFO
+		Dim ckData As New MMCKINFO
 		Dim ck As New MMCKINFO
 		Dim ckRIFF As New MMCKINFO
 
@@ -279,15 +279,15 @@ Public Class Signal
 		iRetVal = mmioAscend(sound, ck, 0)
 
 		'// descend into the data chunk
-		parentck.ckid = mmioStringToFOURCC("data", 0)
-		iRetVal = mmioDescend(sound, parentck, ckRIFF, MMIO_FINDCHUNK)
+		ckData.ckid = mmioStringToFOURCC("data", 0)
+		iRetVal = mmioDescend(sound, ckData, ckRIFF, MMIO_FINDCHUNK)
 
 		' make sure we got the right kind of chunk
 		If iRetVal Then
 			mmioClose(sound, 0)
 			Return False
 		End If
-		dwSizeInBytes = parentck.ckSize
+		dwSizeInBytes = ckData.ckSize
 
 		Dim bytesperchannel As Integer
 
@@ -378,7 +378,7 @@ Public Class Signal
 
 		Dim i, j As Integer
 
-		Dim parentck As New MMCKINFO
+		Dim ckData As New MMCKINFO
 		Dim ck As New MMCKINFO
 		Dim ckRIFF As New MMCKINFO
 
@@ -415,15 +415,15 @@ Public Class Signal
 		iRetVal = mmioAscend(sound, ck, 0)
 
 		'// descend into the data chunk
-		parentck.ckid = mmioStringToFOURCC("data", 0)
-		iRetVal = mmioDescend(sound, parentck, ckRIFF, MMIO_FINDCHUNK)
+		ckData.ckid = mmioStringToFOURCC("data", 0)
+		iRetVal = mmioDescend(sound, ckData, ckRIFF, MMIO_FINDCHUNK)
 
 		' make sure we got the right kind of chunk
 		If iRetVal Then
 			mmioClose(sound, 0)
 			Return False
 		End If
-		dwSizeInBytes = parentck.ckSize
+		dwSizeInBytes = ckData.ckSize
 
 		Dim bytesperchannel As Integer
 
@@ -509,7 +509,7 @@ Public Class Signal
 		Dim gchPinned As System.Runtime.InteropServices.GCHandle
 		Dim wfm As WAVEFORMATEX
 		Dim chunk As MMCKINFO
-		Dim parentck As MMCKINFO
+		Dim ckFmt As MMCKINFO
 		Dim ckRIFF As MMCKINFO
 
 		' open the wave file
@@ -522,9 +522,9 @@ Public Class Signal
 		mmioCreateChunk(sound, ckRIFF, MMIO_CREATERIFF)
 
 		' create fmt chunk
-		parentck.ckid = mmioStringToFOURCC("fmt ", 0)
-		parentck.ckSize = &H12
-		mmioCreateChunk(sound, parentck, 0)
+		ckFmt.ckid = mmioStringToFOURCC("fmt ", 0)
+		ckFmt.ckSize = &H12
+		mmioCreateChunk(sound, ckFmt, 0)
 
 		wfm.wFormatTag = WAVE_FORMAT_PCM
 		wfm.nChannels = 1
@@ -540,7 +540,7 @@ Public Class Signal
 		mmioWrite(sound, gchPinned2.AddrOfPinnedObject(), &H12)
 		gchPinned2.Free()
 
-		mmioAscend(sound, parentck, 0)
+		mmioAscend(sound, ckFmt, 0)
 
 		' create the data chunk
 		chunk.ckid = mmioStringToFOURCC("data", 0)
